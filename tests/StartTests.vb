@@ -1,0 +1,57 @@
+' Jobs 1 to 4: the start, the sim and USB links at start, and panels plugged and unplugged.
+Public Class StartTests
+
+    <Fact>
+    Public Sub Start_ShowsTheAssemblyVersionAndLinksTheSim()
+        Using cockpit As New Cockpit()
+            Assert.Equal("Version 1.0.150.2", cockpit.Status("LabelVersion"))
+            Assert.StartsWith("SOLRIRIOLink", cockpit.Status("About"))
+            Assert.Equal("Connected", cockpit.Status("FSXStat"))
+            Assert.Empty(cockpit.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Start_WithoutTheSim_SaysSoAndRunsOnUnlinked()
+        Using cockpit As New Cockpit(sim:=False)
+            Assert.Equal({"Flight Simulator X not found!"}, cockpit.Dialogs)
+            Assert.Equal("Not Connected", cockpit.Status("FSXStat"))
+            Assert.True(cockpit.Window.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Start_WithoutTheHidLibrary_SaysSoAndCloses()
+        Using cockpit As New Cockpit(hid:=False)
+            Assert.StartsWith("USB connection error.", cockpit.Dialogs(0))
+            Assert.True(cockpit.WaitFor(Function() cockpit.Window.IsDisposed))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Panels_ReadConnectedWhilePlugged()
+        Using cockpit As New Cockpit()
+            cockpit.Plug("2AC")
+            cockpit.Plug("2AD")
+            cockpit.Plug("2B0")
+            Assert.True(cockpit.WaitFor(Function() cockpit.Status("AudioStat") = "Connected"))
+            Assert.Equal("Connected", cockpit.Status("PFDStat"))
+            Assert.Equal("Connected", cockpit.Status("MFDStat"))
+            HIDDLLInterface.Input("unplug 2AC")
+            HIDDLLInterface.Input("unplug 2AD")
+            HIDDLLInterface.Input("unplug 2B0")
+            Assert.True(cockpit.WaitFor(Function() cockpit.Status("AudioStat") = "Not Connected"))
+            Assert.Equal("Not Connected", cockpit.Status("PFDStat"))
+            Assert.Equal("Not Connected", cockpit.Status("MFDStat"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Panels_OfAnotherVendor_ChangeNothing()
+        Using cockpit As New Cockpit()
+            cockpit.Plug("2AC", vid:="1234")
+            cockpit.Pump(200)
+            Assert.Equal("Not Connected", cockpit.Status("PFDStat"))
+        End Using
+    End Sub
+End Class
