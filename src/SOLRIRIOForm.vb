@@ -1283,6 +1283,7 @@ Public Class SOLRIRIOForm
     'PFD1.NAV: Boolean
     'PFD1.NoseDn: Boolean
     'PFD1.NoseUP: Boolean
+    'PFD1.FD5: Boolean
 
     Private Sub Set_PFD1_AP()
         ' Handles the some infrequent comands in the autopilot
@@ -1311,6 +1312,11 @@ Public Class SOLRIRIOForm
             ' Nav-GPS hold 
             Fsx_SimConnect.TransmitClientEvent(0, APEvents.AP_NAV, 0, PriorityGroup.SIMCONNECT_GROUP_PRIORITY_HIGHEST, SIMCONNECT_EVENT_FLAG.GROUPID_IS_PRIORITY)
             PFD1.NAV = False
+        End If
+        If PFD1.FD5 Then
+            ' Flight director
+            Fsx_SimConnect.TransmitClientEvent(0, APEvents.AP_FD, 0, PriorityGroup.SIMCONNECT_GROUP_PRIORITY_HIGHEST, SIMCONNECT_EVENT_FLAG.GROUPID_IS_PRIORITY)
+            PFD1.FD5 = False
         End If
         If PFD1.NoseDn Then
             ' Nose dn
@@ -2057,6 +2063,7 @@ Public Class SOLRIRIOForm
     'MFD1.NAV: Boolean
     'MFD1.NoseDn: Boolean
     'MFD1.NoseUP: Boolean
+    'MFD1.FD5: Boolean
 
     Private Sub Set_MFD1_AP()
         ' Handles the some infrequent comands in the autopilot
@@ -2082,6 +2089,11 @@ Public Class SOLRIRIOForm
             ' Nav-GPS hold 
             Fsx_SimConnect.TransmitClientEvent(0, APEvents.AP_NAV, 0, PriorityGroup.SIMCONNECT_GROUP_PRIORITY_HIGHEST, SIMCONNECT_EVENT_FLAG.GROUPID_IS_PRIORITY)
             MFD1.NAV = False
+        End If
+        If MFD1.FD5 Then
+            ' Flight director
+            Fsx_SimConnect.TransmitClientEvent(0, APEvents.AP_FD, 0, PriorityGroup.SIMCONNECT_GROUP_PRIORITY_HIGHEST, SIMCONNECT_EVENT_FLAG.GROUPID_IS_PRIORITY)
+            MFD1.FD5 = False
         End If
         ' Unlike the PFD, the MFD nose buttons move the altitude target by 100 ft instead of
         ' sending pitch events.
