@@ -672,6 +672,7 @@ Public Class PFD
         Static APRtmp As Byte = 0
 
         Static SYncCourseTmp As Byte = 0
+        Static SSynchroTmp As Byte = 0
         Static MenuTmp As Byte = 0
         Static GoDirecttmp As Byte = 0
         Static PROCtmp As Byte = 0
@@ -744,11 +745,13 @@ Public Class PFD
                                         SCOMtmp = 0
                                     End If
 
-                                    ' Unlike the other buttons, this one has no held marker. Every
-                                    ' accepted button packet with byte 6 = &H40 sets it True
-                                    ' again, even while the button is held down.
                                     If m_BufferIn(6) = &H40 Then ' S = 13 "R41B.6
-                                        m_SSynchro = True
+                                        If SSynchroTmp = 0 Then
+                                            m_SSynchro = True
+                                            SSynchroTmp = 1
+                                        End If
+                                    Else
+                                        SSynchroTmp = 0
                                     End If
 
                                     If m_BufferIn(2) = &H1 Then
