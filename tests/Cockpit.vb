@@ -13,7 +13,7 @@ Public Class Cockpit
     Private ReadOnly m_Output As IO.TextWriter = IO.TextWriter.Synchronized(m_Text)
     Private ReadOnly m_Console As IO.TextWriter = Console.Out
     Private ReadOnly m_Answer As New Timer With {.Interval = 50}
-    Private ReadOnly m_Plugged As New List(Of String)
+    Private ReadOnly m_Pids As New List(Of String)
 
     Public Sub New(Optional ByVal hid As Boolean = True, Optional ByVal sim As Boolean = True)
         Console.SetOut(m_Output)
@@ -62,17 +62,58 @@ Public Class Cockpit
     End Sub
 
     ''' <summary>
-    ''' Plugs a panel (PID in hex) of the given vendor; it is unplugged again when the test ends.
+    ''' Hands a line to the HID stand-in. Panels plugged and reports set are cleared when the test ends.
     ''' </summary>
-    Public Sub Plug(ByVal pid As String, Optional ByVal vid As String = "D59")
-        HIDDLLInterface.Input("plug " & vid & " " & pid)
-        m_Plugged.Add(pid)
+    Public Sub Hid(ByVal line As String)
+        HIDDLLInterface.Input(line)
+        Dim words() As String = line.Split(" "c)
+        If words(0) = "plug" Then m_Pids.Add(words(2)) Else m_Pids.Add(words(0))
         Pump(100)
     End Sub
 
+    ''' <summary>
+    ''' Hands a line to the sim stand-in and lets its frame reach the window.
+    ''' </summary>
+    Public Sub Sim(ByVal line As String)
+        SimConnect.Input(line)
+        Pump(100)
+    End Sub
+
+    ''' <summary>
+    ''' The events sent to the sim so far, each as NAME data.
+    ''' </summary>
+    Public Function Events() As String()
+        Return Output().Split(ControlChars.Lf).Where(Function(line) line.StartsWith("event ")).Select(Function(line) line.Substring(6).Trim()).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Stops the window's timer and gives it a bezel of the test's own (PFD1 or MFD1 by product
+    ''' ID), so that the test feeds its packets and runs each tick itself.
+    ''' </summary>
+    Public Function Bezel(ByVal pid As Integer) As PFD
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        CType(GetType(SOLRIRIOForm).GetProperty("Timer", flags).GetValue(Window), Timer).Stop()
+        Dim panel As New PFD(pid)
+        GetType(SOLRIRIOForm).GetField(If(pid = &H2AC, "PFD1", "MFD1"), flags).SetValue(Window, panel)
+        Return panel
+    End Function
+
+    ''' <summary>
+    ''' Hands the bezel one packet (byte 1 first, byte 0 is 0), waits out its button lockout, then
+    ''' runs one tick of the window's routine for it.
+    ''' </summary>
+    Public Sub Tick(ByVal panel As PFD, ByVal pid As Integer, ByVal ParamArray packet() As Byte)
+        panel.BufferIn = New Byte() {0}.Concat(packet).ToArray()
+        Threading.Thread.Sleep(150)
+        If pid = &H2AC Then Window.Process_PFD1() Else Window.Process_MFD1()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each pid As String In m_Plugged
+        For Each pid As String In m_Pids.Distinct()
             HIDDLLInterface.Input("unplug " & pid)
+            For Each kind As String In {"C1", "C2", "C3"}
+                HIDDLLInterface.Input(pid & " 00 " & kind & " 00 00 00 00 00 00 00")
+            Next
         Next
         Pump(100)
         If Not Window.IsDisposed Then Window.Close()
