@@ -11,7 +11,7 @@ Friend Module StandIn
         Dim path As String = Environment.GetEnvironmentVariable(variable)
         Dim reader As IO.StreamReader
         Try
-            reader = New IO.StreamReader(New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.ReadWrite))
+            reader = New IO.StreamReader(New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite))
         Catch ex As Exception
             Return False
         End Try

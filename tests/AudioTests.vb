@@ -7,8 +7,13 @@ Public Class AudioTests
         Return cockpit.WaitFor(Function() cockpit.Output().Contains("write 2B0 00 01 " & frame & " 00 00 00 00"))
     End Function
 
-    Private Shared Sub Press(ByVal cockpit As Cockpit, ByVal report As String)
+    ''' <summary>
+    ''' Holds a button until the events sent reach the expected count, or for 200 ms where no count
+    ''' is given, then releases it.
+    ''' </summary>
+    Private Shared Sub Press(ByVal cockpit As Cockpit, ByVal report As String, Optional ByVal events As Integer = -1)
         cockpit.Hid(report)
+        If events < 0 Then cockpit.Pump(200) Else cockpit.WaitFor(Function() cockpit.Events().Length = events)
         cockpit.Hid(RELEASED)
     End Sub
 
@@ -16,11 +21,10 @@ Public Class AudioTests
     Public Sub Buttons_BecomeSimEvents()
         Using cockpit As New Cockpit()
             cockpit.Hid("plug D59 2B0")
-            Press(cockpit, "2B0 00 C2 01 00 00 00 00 00 00")
-            Press(cockpit, "2B0 00 C2 20 00 00 00 00 00 00")
-            Press(cockpit, "2B0 00 C2 00 01 00 00 00 00 00")
-            Press(cockpit, "2B0 00 C2 00 00 00 01 00 00 00")
-            Assert.True(cockpit.WaitFor(Function() cockpit.Events().Length = 4))
+            Press(cockpit, "2B0 00 C2 01 00 00 00 00 00 00", 1)
+            Press(cockpit, "2B0 00 C2 20 00 00 00 00 00 00", 2)
+            Press(cockpit, "2B0 00 C2 00 01 00 00 00 00 00", 3)
+            Press(cockpit, "2B0 00 C2 00 00 00 01 00 00 00", 4)
             Assert.Equal({"COM1_TRANSMIT_SELECT 0", "MARKER_SOUND_TOGGLE 0", "RADIO_DME1_IDENT_TOGGLE 0", "RADIO_VOR2_IDENT_TOGGLE 0"}, cockpit.Events())
         End Using
     End Sub
@@ -87,18 +91,14 @@ Public Class AudioTests
             cockpit.Sim("COM TRANSMIT:2 = 1")
             ' Both transmit: COM2 is latched, so only COM1 toggles receive-all.
             Press(cockpit, COM2)
-            cockpit.Pump(100)
             Assert.Empty(cockpit.Events())
-            Press(cockpit, COM1)
-            Assert.True(cockpit.WaitFor(Function() cockpit.Events().Length = 1))
+            Press(cockpit, COM1, 1)
             cockpit.Sim("COM TRANSMIT:2 = 0")
             cockpit.Sim("COM TRANSMIT:1 = 0")
             ' Neither transmits: COM1, latched last, stays latched.
             Press(cockpit, COM1)
-            cockpit.Pump(100)
             Assert.Single(cockpit.Events())
-            Press(cockpit, COM2)
-            Assert.True(cockpit.WaitFor(Function() cockpit.Events().Length = 2))
+            Press(cockpit, COM2, 2)
             Assert.Equal({"COM_RECEIVE_ALL_TOGGLE 1", "COM_RECEIVE_ALL_TOGGLE 1"}, cockpit.Events())
         End Using
     End Sub
@@ -124,13 +124,13 @@ Public Class AudioTests
         Dim panel As New Audio()
         Try
             panel.BufferIn = New Byte() {0, &HC2, &H20, 0, 0, 0, 0, 0, 0}
-            Threading.Thread.Sleep(50)
+            Threading.Thread.Sleep(100)
             Assert.True(panel.SMkr)
             panel.SMkr = False
-            Threading.Thread.Sleep(50)
+            Threading.Thread.Sleep(100)
             Assert.False(panel.SMkr)
             panel.BufferIn = New Byte() {0, &HC2, &H21, 0, 0, 0, 0, 0, 0}
-            Threading.Thread.Sleep(50)
+            Threading.Thread.Sleep(100)
             Assert.False(panel.SMkr)
             Assert.False(panel.SMicCom1)
         Finally

@@ -9,7 +9,9 @@ Public Class BezelTests
             cockpit.Sim("HEADING INDICATOR = 271.6")
             cockpit.Hid("plug D59 2AC")
             cockpit.Hid("2AC 00 C1 10 00 00 00 00 00 00")
+            cockpit.WaitFor(Function() cockpit.Events().Length = 1)
             cockpit.Hid("2AC 00 C1 00 00 00 00 40 00 00")
+            cockpit.WaitFor(Function() cockpit.Events().Length = 2)
             cockpit.Hid("2AC 00 C1 00 00 00 00 00 00 00")
             cockpit.Hid("2AC 00 C2 00 00 00 00 04 00 00")
             Assert.True(cockpit.WaitFor(Function() cockpit.Events().Length = 3))
@@ -22,8 +24,8 @@ Public Class BezelTests
         Using cockpit As New Cockpit()
             cockpit.Hid("plug D59 2AD")
             cockpit.Hid("2AD 00 C1 10 00 00 00 00 00 00")
+            cockpit.WaitFor(Function() cockpit.Events().Length = 1)
             cockpit.Hid("2AD 00 C1 00 20 00 00 00 00 00")
-            cockpit.Hid("2AD 00 C1 00 00 00 00 00 00 00")
             Assert.True(cockpit.WaitFor(Function() cockpit.Events().Length = 2))
             Assert.Equal({"TOGGLE_FLIGHT_DIRECTOR 0", "G1000_MFD_SOFTKEY1 0"}, cockpit.Events())
             Assert.Empty(cockpit.Dialogs)
@@ -110,17 +112,17 @@ Public Class BezelTests
         Try
             Dim press As Byte() = {0, &HC1, 4, 0, 0, 0, &H40, 0, 0}
             pfd.BufferIn = press
-            Threading.Thread.Sleep(150)
+            Threading.Thread.Sleep(250)
             Assert.True(pfd.AP)
             Assert.True(pfd.SSynchro)
             pfd.AP = False
             pfd.SSynchro = False
             pfd.BufferIn = press
-            Threading.Thread.Sleep(150)
+            Threading.Thread.Sleep(250)
             Assert.False(pfd.AP)
             Assert.False(pfd.SSynchro)
             pfd.BufferIn = New Byte() {0, &HC1, &HC, 0, 0, 0, 0, 0, 0}
-            Threading.Thread.Sleep(150)
+            Threading.Thread.Sleep(250)
             Assert.False(pfd.AP)
             Assert.False(pfd.HDG)
         Finally

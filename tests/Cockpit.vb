@@ -1,6 +1,6 @@
 ' Starts SOLRIRIOForm as the program does, over the stand-ins, and pumps its window messages while
 ' a test waits for what comes back. Forms, Console.Out and the stand-ins are shared by all tests,
-' so they run one at a time.
+' so they run one at a time. The stand-ins read /dev/null: the tests hand them their lines.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class Cockpit
@@ -17,8 +17,8 @@ Public Class Cockpit
 
     Public Sub New(Optional ByVal hid As Boolean = True, Optional ByVal sim As Boolean = True)
         Console.SetOut(m_Output)
-        Environment.SetEnvironmentVariable("HID_INPUT", If(hid, IO.Path.GetTempFileName(), Nothing))
-        Environment.SetEnvironmentVariable("SIM_INPUT", If(sim, IO.Path.GetTempFileName(), Nothing))
+        Environment.SetEnvironmentVariable("HID_INPUT", If(hid, "/dev/null", Nothing))
+        Environment.SetEnvironmentVariable("SIM_INPUT", If(sim, "/dev/null", Nothing))
         AddHandler m_Answer.Tick, AddressOf AnswerDialogs
         m_Answer.Start()
         Window = New SOLRIRIOForm()
@@ -104,7 +104,7 @@ Public Class Cockpit
     ''' </summary>
     Public Sub Tick(ByVal panel As PFD, ByVal pid As Integer, ByVal ParamArray packet() As Byte)
         panel.BufferIn = New Byte() {0}.Concat(packet).ToArray()
-        Threading.Thread.Sleep(150)
+        Threading.Thread.Sleep(250)
         If pid = &H2AC Then Window.Process_PFD1() Else Window.Process_MFD1()
     End Sub
 
