@@ -14,6 +14,7 @@ Public Class Cockpit
     Private ReadOnly m_Console As IO.TextWriter = Console.Out
     Private ReadOnly m_Answer As New Timer With {.Interval = 50}
     Private ReadOnly m_Pids As New List(Of String)
+    Private ReadOnly m_Variables As New List(Of String)
 
     Public Sub New(Optional ByVal hid As Boolean = True, Optional ByVal sim As Boolean = True)
         Console.SetOut(m_Output)
@@ -72,10 +73,12 @@ Public Class Cockpit
     End Sub
 
     ''' <summary>
-    ''' Hands a line to the sim stand-in and lets its frame reach the window.
+    ''' Hands a line to the sim stand-in and lets its frame reach the window. Variables set are set
+    ''' back to 0 when the test ends.
     ''' </summary>
     Public Sub Sim(ByVal line As String)
         SimConnect.Input(line)
+        If line.Contains("=") Then m_Variables.Add(line.Split("="c)(0))
         Pump(100)
     End Sub
 
@@ -114,6 +117,9 @@ Public Class Cockpit
             For Each kind As String In {"C1", "C2", "C3"}
                 HIDDLLInterface.Input(pid & " 00 " & kind & " 00 00 00 00 00 00 00")
             Next
+        Next
+        For Each variable As String In m_Variables
+            SimConnect.Input(variable & "= 0")
         Next
         Pump(100)
         If Not Window.IsDisposed Then Window.Close()
