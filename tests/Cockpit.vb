@@ -68,7 +68,7 @@ Public Class Cockpit
     Public Sub Hid(ByVal line As String)
         HIDDLLInterface.Input(line)
         Dim words() As String = line.Split(" "c)
-        If words(0) = "plug" Then m_Pids.Add(words(2)) Else m_Pids.Add(words(0))
+        If words(0) = "plug" Then m_Pids.Add(words(2)) Else If words(0) <> "unplug" Then m_Pids.Add(words(0))
         Pump(100)
     End Sub
 
