@@ -68,8 +68,9 @@ Public Module HIDDLLInterface
                     m_Panels(handle) = New Panel With {.Vid = Convert.ToInt32(words(1), 16), .Pid = Convert.ToInt32(words(2), 16)}
                     StandIn.Post(m_Window, WM_DEVICECHANGE, 1, handle)
                 Case "unplug"
+                    Dim pid As Integer = Convert.ToInt32(words(1), 16)
                     For Each entry As KeyValuePair(Of Integer, Panel) In m_Panels
-                        If entry.Value.OnBus AndAlso entry.Value.Pid = Convert.ToInt32(words(1), 16) Then
+                        If entry.Value.OnBus AndAlso entry.Value.Pid = pid Then
                             entry.Value.OnBus = False
                             StandIn.Post(m_Window, WM_DEVICECHANGE, 2, entry.Key)
                         End If

@@ -122,9 +122,10 @@ Namespace Global.Microsoft.FlightSimulator.SimConnect
         End Sub
 
         Public Sub AddToDataDefinition(ByVal defineID As [Enum], ByVal name As String, ByVal units As String, ByVal type As SIMCONNECT_DATATYPE, ByVal epsilon As Single, ByVal datumID As UInteger)
+            Dim id As UInteger = Convert.ToUInt32(defineID)
             SyncLock m_Messages
-                If Not m_Definitions.ContainsKey(Convert.ToUInt32(defineID)) Then m_Definitions(Convert.ToUInt32(defineID)) = New List(Of String)
-                m_Definitions(Convert.ToUInt32(defineID)).Add(name)
+                If Not m_Definitions.ContainsKey(id) Then m_Definitions(id) = New List(Of String)
+                m_Definitions(id).Add(name)
             End SyncLock
         End Sub
 

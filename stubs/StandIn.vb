@@ -27,13 +27,14 @@ Friend Module StandIn
         Return True
     End Function
 
+    ' Under Mono a window message is posted by the internal XplatUI.PostMessage, found once.
+    Private ReadOnly m_Msg As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.Msg")
+    Private ReadOnly m_PostMessage As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic, Nothing, New Type() {GetType(IntPtr), m_Msg, GetType(IntPtr), GetType(IntPtr)}, Nothing)
+
     ''' <summary>
-    ''' Posts a message to the window's queue; under Mono this is the internal XplatUI.PostMessage.
+    ''' Posts a message to the window's queue.
     ''' </summary>
     Sub Post(ByVal window As IntPtr, ByVal message As Integer, ByVal wParam As Integer, ByVal lParam As Integer)
-        Dim msg As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.Msg")
-        Dim xplat As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI")
-        Dim postMessage As Reflection.MethodInfo = xplat.GetMethod("PostMessage", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic, Nothing, New Type() {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing)
-        postMessage.Invoke(Nothing, New Object() {window, [Enum].ToObject(msg, message), New IntPtr(wParam), New IntPtr(lParam)})
+        m_PostMessage.Invoke(Nothing, New Object() {window, [Enum].ToObject(m_Msg, message), New IntPtr(wParam), New IntPtr(lParam)})
     End Sub
 End Module
