@@ -373,7 +373,7 @@ Public Class Audio
     ''' </summary>
     Public WriteOnly Property BufferIn() As Byte()
         Set(ByVal Value As Byte())
-            For index As Byte = 0 To Value.Length - 1
+            For index As Integer = 0 To Value.Length - 1
                 m_BufferIn(index) = Value(index)
             Next
         End Set

@@ -587,7 +587,7 @@ Public Class PFD
             ' The receive buffer holds 11 bytes, indexes 0 to 10. A longer array fails on index
             ' 11. A shorter one overwrites only the front of the buffer and leaves older bytes
             ' behind it.
-            For i As Byte = 0 To value.Length - 1
+            For i As Integer = 0 To value.Length - 1
                 m_BufferIn(i) = value(i)
             Next
             ' The flag is raised only after the copy has finished, so the receive thread does not

@@ -133,6 +133,7 @@ Public Class AudioTests
             Threading.Thread.Sleep(100)
             Assert.False(panel.SMkr)
             Assert.False(panel.SMicCom1)
+            panel.BufferIn = New Byte() {}
         Finally
             panel.Halt()
         End Try

@@ -125,6 +125,7 @@ Public Class BezelTests
             Threading.Thread.Sleep(250)
             Assert.False(pfd.AP)
             Assert.False(pfd.HDG)
+            pfd.BufferIn = New Byte() {}
         Finally
             pfd.Halt()
         End Try
