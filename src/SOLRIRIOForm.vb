@@ -2422,9 +2422,13 @@ Public Class SOLRIRIOForm
 
     ''' <summary>
     ''' This polls every 50 ms, the interval set in the designer. Panels are processed in a fixed
-    ''' order (PFD, MFD, audio), and a panel is skipped until its object exists.
+    ''' order (PFD, MFD, audio), and a panel is skipped until its object exists. Nothing is
+    ''' processed while the sim is not linked, since every event goes through Fsx_SimConnect.
     ''' </summary>
     Private Sub Timer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer.Tick
+        If Fsx_SimConnect Is Nothing Then
+            Exit Sub
+        End If
         If PFD1 IsNot Nothing Then
             Process_PFD1()
         End If

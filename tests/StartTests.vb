@@ -16,6 +16,11 @@ Public Class StartTests
         Using cockpit As New Cockpit(sim:=False)
             Assert.Equal({"Flight Simulator X not found!"}, cockpit.Dialogs)
             Assert.Equal("Not Connected", cockpit.Status("FSXStat"))
+            ' A panel plugged meanwhile has no sim to send its presses to.
+            cockpit.Hid("plug D59 2AC")
+            cockpit.Hid("2AC 00 C1 04 00 00 00 00 00 00")
+            cockpit.Pump(200)
+            Assert.Empty(cockpit.Events())
             Assert.True(cockpit.Window.Visible)
         End Using
     End Sub
