@@ -281,14 +281,13 @@ Public Class PFD
             m_S7 = value
         End Set
     End Property
-    ''' <summary>
-    ''' No setter, so callers cannot reset this flag. Once the receive thread sets it, it reads True
-    ''' for the life of the instance.
-    ''' </summary>
-    Public ReadOnly Property S8() As Boolean
+    Public Property S8() As Boolean
         Get
             Return m_S8
         End Get
+        Set(value As Boolean)
+            m_S8 = value
+        End Set
     End Property
 
     Public Property ALT() As Boolean
@@ -308,13 +307,13 @@ Public Class PFD
             m_S10 = value
         End Set
     End Property
-    ''' <summary>
-    ''' Same as S8: read-only, so a set flag cannot be cleared from outside.
-    ''' </summary>
-    Public ReadOnly Property S11() As Boolean
+    Public Property S11() As Boolean
         Get
             Return m_S11
         End Get
+        Set(value As Boolean)
+            m_S11 = value
+        End Set
     End Property
 
 
