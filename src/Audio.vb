@@ -373,9 +373,13 @@ Public Class Audio
     ''' </summary>
     Public WriteOnly Property BufferIn() As Byte()
         Set(ByVal Value As Byte())
-            For index As Integer = 0 To Value.Length - 1
-                m_BufferIn(index) = Value(index)
-            Next
+            ' The lock waits out a parse in progress, so the receive thread never reads the kind
+            ' of one report with the data of another.
+            SyncLock m_BufferIn
+                For index As Integer = 0 To Value.Length - 1
+                    m_BufferIn(index) = Value(index)
+                Next
+            End SyncLock
         End Set
     End Property
 
@@ -441,7 +445,8 @@ Public Class Audio
 
         While Not (aborting)
             ' Any other value of byte 1, including 0 before the first report is copied in, leaves
-            ' the knobs and flags unchanged.
+            ' the knobs and flags unchanged. The buffer stays locked until the whole report is read.
+            Threading.Monitor.Enter(m_BufferIn)
             Select Case m_BufferIn(1)
                 Case &HC1
                     ' Knob positions are kept raw, one byte each, with no scaling.
@@ -527,6 +532,7 @@ Public Class Audio
                     End If
 
             End Select
+            Threading.Monitor.Exit(m_BufferIn)
             Threading.Thread.Sleep(10)
         End While
     End Sub

@@ -586,9 +586,13 @@ Public Class PFD
             ' The receive buffer holds 11 bytes, indexes 0 to 10. A longer array fails on index
             ' 11. A shorter one overwrites only the front of the buffer and leaves older bytes
             ' behind it.
-            For i As Integer = 0 To value.Length - 1
-                m_BufferIn(i) = value(i)
-            Next
+            ' The lock waits out a parse in progress, so the receive thread never reads a mix of
+            ' two packets.
+            SyncLock m_BufferIn
+                For i As Integer = 0 To value.Length - 1
+                    m_BufferIn(i) = value(i)
+                Next
+            End SyncLock
             ' The flag is raised only after the copy has finished, so the receive thread does not
             ' start parsing a half-copied packet.
             DataAvailable = True
@@ -683,9 +687,12 @@ Public Class PFD
         While Not aborting
 
             If DataAvailable Then
-                ' The flag is cleared before parsing. If a new packet is copied in while parsing
-                ' is still running, it raises the flag again and is picked up on the next pass.
+                ' The flag is cleared before parsing. A new packet that arrives while parsing is
+                ' still running is copied in once the lock is let go, raises the flag again and is
+                ' picked up on the next pass.
                 DataAvailable = False
+                ' The buffer stays locked until the whole packet is parsed.
+                Threading.Monitor.Enter(m_BufferIn)
                 ' Byte 1 gives the packet type. 193 carries button states, and 194 and 195 carry
                 ' knob values. Any other type is ignored. Byte 0 is not looked at.
                 Select Case m_BufferIn(1)
@@ -1057,6 +1064,7 @@ Public Class PFD
                         m_RZoom = m_BufferIn(8)
 
                 End Select
+                Threading.Monitor.Exit(m_BufferIn)
             End If
 
 
