@@ -29,9 +29,9 @@ Partial Class SOLRIRIOForm
         Me.LabelVersion = New System.Windows.Forms.Label()
         Me.GroupBoxLinkStatus = New System.Windows.Forms.GroupBox()
         Me.LabelFSX = New System.Windows.Forms.Label()
-        Me.Label1 = New System.Windows.Forms.Label()
-        Me.Label2 = New System.Windows.Forms.Label()
-        Me.Label3 = New System.Windows.Forms.Label()
+        Me.LabelPFD = New System.Windows.Forms.Label()
+        Me.LabelMFD = New System.Windows.Forms.Label()
+        Me.LabelAudio = New System.Windows.Forms.Label()
         Me.FSXStat = New System.Windows.Forms.Label()
         Me.PFDStat = New System.Windows.Forms.Label()
         Me.MFDStat = New System.Windows.Forms.Label()
@@ -77,9 +77,9 @@ Partial Class SOLRIRIOForm
         Me.GroupBoxLinkStatus.Controls.Add(Me.MFDStat)
         Me.GroupBoxLinkStatus.Controls.Add(Me.PFDStat)
         Me.GroupBoxLinkStatus.Controls.Add(Me.FSXStat)
-        Me.GroupBoxLinkStatus.Controls.Add(Me.Label3)
-        Me.GroupBoxLinkStatus.Controls.Add(Me.Label2)
-        Me.GroupBoxLinkStatus.Controls.Add(Me.Label1)
+        Me.GroupBoxLinkStatus.Controls.Add(Me.LabelAudio)
+        Me.GroupBoxLinkStatus.Controls.Add(Me.LabelMFD)
+        Me.GroupBoxLinkStatus.Controls.Add(Me.LabelPFD)
         Me.GroupBoxLinkStatus.Controls.Add(Me.LabelFSX)
         Me.GroupBoxLinkStatus.ForeColor = System.Drawing.SystemColors.ControlText
         Me.GroupBoxLinkStatus.Location = New System.Drawing.Point(28, 139)
@@ -99,35 +99,35 @@ Partial Class SOLRIRIOForm
         Me.LabelFSX.TabIndex = 0
         Me.LabelFSX.Text = "FSX     :"
         '
-        'Label1
+        'LabelPFD
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label1.Location = New System.Drawing.Point(17, 47)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(46, 13)
-        Me.Label1.TabIndex = 2
-        Me.Label1.Text = "PFD     :"
+        Me.LabelPFD.AutoSize = True
+        Me.LabelPFD.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LabelPFD.Location = New System.Drawing.Point(17, 47)
+        Me.LabelPFD.Name = "LabelPFD"
+        Me.LabelPFD.Size = New System.Drawing.Size(46, 13)
+        Me.LabelPFD.TabIndex = 2
+        Me.LabelPFD.Text = "PFD     :"
         '
-        'Label2
+        'LabelMFD
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label2.Location = New System.Drawing.Point(16, 69)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(48, 13)
-        Me.Label2.TabIndex = 4
-        Me.Label2.Text = "MFD     :"
+        Me.LabelMFD.AutoSize = True
+        Me.LabelMFD.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LabelMFD.Location = New System.Drawing.Point(16, 69)
+        Me.LabelMFD.Name = "LabelMFD"
+        Me.LabelMFD.Size = New System.Drawing.Size(48, 13)
+        Me.LabelMFD.TabIndex = 4
+        Me.LabelMFD.Text = "MFD     :"
         '
-        'Label3
+        'LabelAudio
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label3.Location = New System.Drawing.Point(17, 91)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(47, 13)
-        Me.Label3.TabIndex = 6
-        Me.Label3.Text = "AUDIO :"
+        Me.LabelAudio.AutoSize = True
+        Me.LabelAudio.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LabelAudio.Location = New System.Drawing.Point(17, 91)
+        Me.LabelAudio.Name = "LabelAudio"
+        Me.LabelAudio.Size = New System.Drawing.Size(47, 13)
+        Me.LabelAudio.TabIndex = 6
+        Me.LabelAudio.Text = "AUDIO :"
         '
         'FSXStat
         '
@@ -195,10 +195,10 @@ Partial Class SOLRIRIOForm
     Friend WithEvents About As System.Windows.Forms.TextBox
     Friend WithEvents LabelVersion As System.Windows.Forms.Label
     Friend WithEvents GroupBoxLinkStatus As System.Windows.Forms.GroupBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LabelPFD As System.Windows.Forms.Label
     Friend WithEvents LabelFSX As System.Windows.Forms.Label
-    Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents LabelAudio As System.Windows.Forms.Label
+    Friend WithEvents LabelMFD As System.Windows.Forms.Label
     Friend WithEvents AudioStat As System.Windows.Forms.Label
     Friend WithEvents MFDStat As System.Windows.Forms.Label
     Friend WithEvents PFDStat As System.Windows.Forms.Label
